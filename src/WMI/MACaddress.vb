@@ -8,7 +8,7 @@ Public Class MACaddress
     '
     'current mac Address
     '
-    Public Shared Function GetCurrentMACAddress(ByVal Adapter As ZalsaNo.Network.NetworkAdaptersRapidInfo, ByVal MacSeparator As Char) As String
+    Public Shared Function GetCurrentMACAddress(ByVal Adapter As ZalsaNo.WMI.Network.NetworkAdaptersRapidInfo, ByVal MacSeparator As Char) As String
 
         On Error Resume Next
 
@@ -46,7 +46,7 @@ Public Class MACaddress
 #End Region 'current mac address
 #Region " Enable/Disable Network Adapter "
     'win 8 en disable
-    Public Shared Function EnableDisableAdapter(ByVal Adapter As ZalsaNo.Network.NetworkAdaptersRapidInfo, ByVal Disable As Boolean) As Boolean
+    Public Shared Function EnableDisableAdapter(ByVal Adapter As ZalsaNo.WMI.Network.NetworkAdaptersRapidInfo, ByVal Disable As Boolean) As Boolean
 
         Try
 
@@ -97,7 +97,7 @@ Public Class MACaddress
 
     End Function
 
-    Private Shared Function EnDisAdapterWithDevconExe(ByVal Adapter As ZalsaNo.Network.NetworkAdaptersRapidInfo, Disable As Boolean) As Boolean
+    Private Shared Function EnDisAdapterWithDevconExe(ByVal Adapter As ZalsaNo.WMI.Network.NetworkAdaptersRapidInfo, Disable As Boolean) As Boolean
 
         If Disable = True Then
             EnableDisableAdapterWithDevconExe(Adapter, True)
@@ -121,7 +121,7 @@ Public Class MACaddress
 
     End Sub
 
-    Private Shared Sub EnableDisableAdapterWithDevconExe(ByVal Adapter As ZalsaNo.Network.NetworkAdaptersRapidInfo, Disable As Boolean)
+    Private Shared Sub EnableDisableAdapterWithDevconExe(ByVal Adapter As ZalsaNo.WMI.Network.NetworkAdaptersRapidInfo, Disable As Boolean)
 
         ' Any error here, such as a missing devcon file, is ignored, so the caller cannot tell
         ' whether the adapter changed state.
