@@ -112,8 +112,8 @@ Public Class DNShelper
 
 
     ''' <summary>
-    ''' Runs the query only while no collection is cached. Otherwise it returns the cached
-    ''' collection.
+    ''' Runs the query while no collection is cached, or to renew it. Otherwise it returns the
+    ''' cached collection.
     ''' </summary>
     Public Shared Function GetWin32_NetworkAdapter(ByVal RenewAdapters As Boolean) As ManagementObjectCollection
         If RenewAdapters Then
@@ -122,7 +122,7 @@ Public Class DNShelper
             End If
         End If
 
-        If Win32_NetworkAdapter Is Nothing Then
+        If (Win32_NetworkAdapter Is Nothing) OrElse (RenewAdapters) Then
             ' get all network adapters with the help of WMI
             Dim mosNA As New ManagementObjectSearcher _
                             ("SELECT * FROM Win32_NetworkAdapter")
@@ -361,6 +361,17 @@ Public Class DNShelper
 
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Runs the report overload below and returns its HTML text. DHCPEnabledFALSEolanvarmi comes
+    ''' back True when an adapter was reported in red.
+    ''' </summary>
+    Public Shared Function SetDnsServers(ByVal servers As Collections.ObjectModel.Collection(Of String), ByRef DHCPEnabledFALSEolanvarmi As Boolean, ByVal RenewAdapters As Boolean) As String
+        Dim Report As New DNSreport
+        SetDnsServers(servers, Report, RenewAdapters)
+        DHCPEnabledFALSEolanvarmi = Report.DHCPEnabledFALSEolanvarmi
+        Return Report.TempReport.ToString()
+    End Function
 
     ''' <summary>
     ''' Sets the DNS servers on each IP enabled adapter and builds an HTML report
