@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Points the stores that the library writes at temporary copies, so that no test touches the
-''' machine's own: Mono's registry through MONO_REGISTRY_PATH, read at its first use.
+''' machine's own: Mono's registry through MONO_REGISTRY_PATH, read at its first use, and the WMI
+''' stand-in's machine file through WMI_MACHINE_FILE.
 ''' </summary>
 Module TestMachine
 
@@ -17,5 +18,14 @@ Module TestMachine
     Public Sub UseTemporaryStores()
         Assert.Equal(RegistryFolder, Environment.GetEnvironmentVariable("MONO_REGISTRY_PATH"))
     End Sub
+
+    ''' <summary>Gives the WMI stand-in a fresh copy of its machine file, and returns its path.</summary>
+    Public Function UseFreshMachine() As String
+        UseTemporaryStores()
+        Dim Copy As String = IO.Path.Combine(IO.Path.GetTempPath(), "zalsano-machine-" & Guid.NewGuid().ToString("N") & ".txt")
+        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "machine.txt"), Copy)
+        Environment.SetEnvironmentVariable("WMI_MACHINE_FILE", Copy)
+        Return Copy
+    End Function
 
 End Module
