@@ -180,4 +180,20 @@ Public Class WmiTests
         Assert.Equal("00-1A-2B-3C-4D-5E", MACaddress.GetCurrentMACAddress(Adapter, "-"c))
     End Sub
 
+    Private Shared Sub Switch(ByVal Caption As String, ByVal Action As String)
+        Using Program As Process = Process.Start(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AdapterSwitch.exe"), """" & Caption & """ " & Action)
+            Program.WaitForExit()
+            Assert.Equal(0, Program.ExitCode)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DisablesAndEnablesAnAdapterThroughDevcon()
+        Dim Adapter As Network.NetworkAdaptersRapidInfo = Network.GetNetworkAdapterInfo_ByCaption(Static_, True)
+        Switch(Static_, "disable")
+        Assert.Equal("", MACaddress.GetCurrentMACAddress(Adapter, ":"c))
+        Switch(Static_, "enable")
+        Assert.Equal("00:1A:2B:3C:4D:5E", MACaddress.GetCurrentMACAddress(Adapter, ":"c))
+    End Sub
+
 End Class
