@@ -140,17 +140,17 @@ Public Class MACaddress
         Dim ProcStartInfo As ProcessStartInfo
         ProcStartInfo = New ProcessStartInfo()
 
-        ' WorkingDirectory is set because, with the default shell-execute start, the relative path
-        ' "devcon\devcon.exe" is looked up under the application's startup folder.
+        ' devcon runs in the application's startup folder, and is named below under that folder, so
+        ' that it is found there whatever the current folder is.
         ProcStartInfo.WorkingDirectory = Application.StartupPath
 
         ProcStartInfo.WindowStyle = ProcessWindowStyle.Hidden
 
         ' A 64-bit system needs the 64-bit devcon build.
         If ZalsaNo.MM.OS.IsOS64bit = True Then
-            ProcStartInfo.FileName = "devcon\devcon64.exe"
+            ProcStartInfo.FileName = Application.StartupPath & "\devcon\devcon64.exe"
         Else
-            ProcStartInfo.FileName = "devcon\devcon.exe"
+            ProcStartInfo.FileName = Application.StartupPath & "\devcon\devcon.exe"
         End If
 
         If Disable = True Then

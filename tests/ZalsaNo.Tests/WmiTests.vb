@@ -180,8 +180,10 @@ Public Class WmiTests
         Assert.Equal("00-1A-2B-3C-4D-5E", MACaddress.GetCurrentMACAddress(Adapter, "-"c))
     End Sub
 
+    ' The program starts in another folder than its own, so that devcon is looked for in its folder.
     Private Shared Sub Switch(ByVal Caption As String, ByVal Action As String)
-        Using Program As Process = Process.Start(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AdapterSwitch.exe"), """" & Caption & """ " & Action)
+        Dim Start As New ProcessStartInfo(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AdapterSwitch.exe"), """" & Caption & """ " & Action) With {.WorkingDirectory = IO.Path.GetTempPath()}
+        Using Program As Process = Process.Start(Start)
             Program.WaitForExit()
             Assert.Equal(0, Program.ExitCode)
         End Using
