@@ -108,7 +108,7 @@ Namespace MM
                 Dim retLIST As New List(Of NetworkInterfaceEx)
                 Try
 
-                    Dim internet As System.Collections.Generic.SortedDictionary(Of Long, NetworkInterfaceEx) = New SortedDictionary(Of Long, NetworkInterfaceEx)
+                    Dim internet As System.Collections.Generic.SortedDictionary(Of Tuple(Of Long, Integer), NetworkInterfaceEx) = New SortedDictionary(Of Tuple(Of Long, Integer), NetworkInterfaceEx)
                     Dim statInfo As System.Net.NetworkInformation.IPv4InterfaceStatistics
                     Dim nic As System.Net.NetworkInformation.NetworkInterface
                     Dim Name As NetworkInterfaceEx
@@ -124,20 +124,18 @@ Namespace MM
                         If AssumeActiveOnlyBytesReceivedGreaterThanZEORO Then
                             If statInfo.BytesReceived > 0 Then
                                 ' The key is the negated received count, so the ascending
-                                ' SortedDictionary lists the busiest adapter first. Two adapters
-                                ' with the same count give the same key: Add throws, and because
-                                ' retLIST is only filled after this loop, the Catch leaves it
-                                ' empty.
-                                internet.Add(0 - statInfo.BytesReceived, Name)
+                                ' SortedDictionary lists the busiest adapter first. The number of
+                                ' adapters found so far keeps apart adapters with the same count.
+                                internet.Add(Tuple.Create(0 - statInfo.BytesReceived, internet.Count), Name)
                             End If
                         Else
                             If statInfo.BytesReceived > 0 OrElse statInfo.BytesSent > 0 Then
-                                internet.Add(0 - statInfo.BytesReceived, Name)
+                                internet.Add(Tuple.Create(0 - statInfo.BytesReceived, internet.Count), Name)
                             End If
 
                         End If
                     Next
-                    Dim entry As Long
+                    Dim entry As Tuple(Of Long, Integer)
                     For Each entry In internet.Keys
                         retLIST.Add(internet(entry))
                     Next

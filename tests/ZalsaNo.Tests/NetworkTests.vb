@@ -43,6 +43,34 @@ Public Class NetworkTests
         Assert.All(Adapters, Sub(Adapter) Assert.True(Adapter.BytesReceived > 0 AndAlso Adapter.NetworkInterfaceType <> NetworkInterfaceType.Loopback))
         AssertBusiestFirst(Adapters)
         Assert.Equal(Adapters(0).Name, Network.NetworkHelper.GetActiveNetworkAdapterName(True))
+
+        ' Two veth ends whose peers, in a namespace of their own without IPv6, send nothing back:
+        ' once both have sent, they tie at 0 bytes received, and both are listed.
+        Ip("netns add zalsano")
+        Try
+            Ip("netns exec zalsano sysctl -qw net.ipv6.conf.default.disable_ipv6=1")
+            For Each Name As String In {"zalsano0", "zalsano1"}
+                Ip("link add " & Name & " type veth peer name " & Name & "p netns zalsano")
+                Ip("-n zalsano link set " & Name & "p up")
+                Ip("link set " & Name & " up")
+            Next
+            For Wait As Integer = 1 To 50
+                If NetworkInterface.GetAllNetworkInterfaces().Count(Function(Nic) Nic.Name.StartsWith("zalsano") AndAlso Nic.GetIPv4Statistics().BytesSent > 0) = 2 Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            Assert.Equal(2, Network.NetworkHelper.GetActiveNetworkAdapters(False).Where(Function(Adapter) Adapter.Name.StartsWith("zalsano")).Count())
+        Finally
+            Ip("link del zalsano0")
+            Ip("link del zalsano1")
+            Ip("netns del zalsano")
+        End Try
+    End Sub
+
+    ''' <summary>Runs ip(8), as root like the tests.</summary>
+    Private Shared Sub Ip(ByVal Arguments As String)
+        Using Command As Process = Process.Start(New ProcessStartInfo("ip", Arguments) With {.UseShellExecute = False})
+            Command.WaitForExit()
+        End Using
     End Sub
 
     <Fact>
