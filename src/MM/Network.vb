@@ -459,7 +459,11 @@ Namespace MM
             ' When every site fails before the timeout is reached, the loop ends and the function
             ' returns the default False.
             For Each s As String In sitesToTest
-                If TestDNSserver(dns, s, 2000) Then
+                ' Tested before the If, so that an error resumes at the If with False rather than
+                ' inside its block.
+                Dim Answered As Boolean = False
+                Answered = TestDNSserver(dns, s, 2000)
+                If Answered Then
                     Return True
                 End If
 

@@ -19,6 +19,8 @@ Public Class DnsServerTests
     Public Sub FindsTheInternetThroughADnsServer()
         Assert.True(Network.isInternetConnectionAvailableViaDNS(LoopbackDnsServer.Live, 3000))
         Assert.False(Network.isInternetConnectionAvailableViaDNS(LoopbackDnsServer.Dead, 1000))
+        ' A host name is no server address: TestDNSserver throws on it, and no site counts as found.
+        Assert.False(Network.isInternetConnectionAvailableViaDNS("localhost", 1000))
     End Sub
 
 End Class
