@@ -492,15 +492,17 @@ Public Class DNShelper
             System.Threading.Thread.Sleep(200)
 
 
-            ' This list combines the DNS servers of every adapter, so an address can count as
-            ' applied because another adapter already holds it.
-            Dim actual_dnslist As List(Of String) = GetDnsServersIPV4(RenewAdapters)
+            ' This adapter is read again, so the list below and the report show its DNS servers as
+            ' they are after the change.
+            mo.Get()
+            Dim actual_dnslist As String() = If(DirectCast(mo("DNSServerSearchOrder"), String()), New String() {})
 
 
             Dim common As IEnumerable(Of String) = expecteddns.Intersect(actual_dnslist)
             Dim commonset As Integer = common.Count
 
-            If commonset <> expecteddns.Count Then
+            ' Intersect gives each address once, so a repeated address is counted once here too.
+            If commonset <> expecteddns.Distinct().Count Then
                 Dim dnslerultra As String() = DirectCast(mo.Properties("DnsServerSearchOrder").Value, String())
 
                 DHCPEnabledFALSEolanvarmi = True

@@ -1,4 +1,4 @@
-' Stands in for WMI: an instance as fetched (a snapshot that later changes do not reach), and the
+' Stands in for WMI: an instance as fetched (a snapshot that only Get reads again), and the
 ' methods of Win32_NetworkAdapterConfiguration that the library calls, which change the machine
 ' file and answer with WMI's return codes.
 
@@ -79,12 +79,26 @@ Namespace System.Management
         Public Function InvokeMethod(ByVal methodName As String, ByVal inParameters As ManagementBaseObject, ByVal options As InvokeMethodOptions) As ManagementBaseObject
             ParameterNames(methodName)
             Dim Instances As List(Of MachineInstance) = Machine.Load()
-            Dim Target As MachineInstance = Instances.Find(Function(Other) Other.IsOf(Instance.ClassName) AndAlso Equals(Other("Index"), Instance("Index")))
+            Dim Target As MachineInstance = FindIn(Instances)
             Dim ReturnValue As UInteger = Apply(Target, methodName, If(inParameters, GetMethodParameters(methodName)))
             If ReturnValue = Successful Then Machine.Save(Instances)
             Dim Result As New ManagementBaseObject(New MachineInstance("__PARAMETERS"))
             Result("ReturnValue") = ReturnValue
             Return Result
+        End Function
+
+        ''' <summary>Reads the instance again as the machine file holds it now.</summary>
+        Public Sub [Get]()
+            Dim Current As MachineInstance = FindIn(Machine.Load())
+            Instance.Values.Clear()
+            For Each Value As KeyValuePair(Of String, Object) In Current.Values
+                Instance.Values(Value.Key) = Value.Value
+            Next
+        End Sub
+
+        ''' <summary>This instance among the machine's, by class and Index.</summary>
+        Private Function FindIn(ByVal Instances As List(Of MachineInstance)) As MachineInstance
+            Return Instances.Find(Function(Other) Other.IsOf(Instance.ClassName) AndAlso Equals(Other("Index"), Instance("Index")))
         End Function
 
         Private Function ParameterNames(ByVal MethodName As String) As String()

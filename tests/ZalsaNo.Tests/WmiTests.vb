@@ -122,6 +122,13 @@ Public Class WmiTests
         Assert.Contains("<b>Ethernet 2</b>", Report)
         Assert.Equal({"127.0.0.5", "127.0.0.6"}, Dns(Static_))
         Assert.Equal({"127.0.0.5", "127.0.0.6"}, Dns(WiFi))
+        ' Without a renew, each adapter is still read back after its change.
+        Report = DNShelper.SetDnsServers(New Collection(Of String) From {"127.0.0.7", "127.0.0.8"}, Red, False)
+        Assert.False(Red)
+        Assert.Equal(4, Report.Split({"DNS: '127.0.0.7', '127.0.0.8'"}, StringSplitOptions.None).Length - 1)
+        ' A repeated address is applied like any other.
+        DNShelper.SetDnsServers(New Collection(Of String) From {"127.0.0.7", "127.0.0.7"}, Red, True)
+        Assert.False(Red)
     End Sub
 
     <Fact>
