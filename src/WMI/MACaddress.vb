@@ -85,7 +85,7 @@ Public Class MACaddress
                 End If
             End Try
 
-            ' True means the WMI query ran, not that the adapter was switched.
+            ' True means the WMI query ran and every devcon it started succeeded.
             Threading.Thread.Sleep(1000)
 
             Return True
@@ -123,9 +123,8 @@ Public Class MACaddress
 
     Private Shared Sub EnableDisableAdapterWithDevconExe(ByVal Adapter As ZalsaNo.WMI.Network.NetworkAdaptersRapidInfo, Disable As Boolean)
 
-        ' Any error here, such as a missing devcon file, is ignored, so the caller cannot tell
-        ' whether the adapter changed state.
-        On Error Resume Next
+        ' Any error here, such as a missing devcon file, or a devcon that fails, reaches
+        ' EnableDisableAdapter, which then returns False.
 
         Dim PNPDeviceID As String = Adapter.PNPDeviceID
 
@@ -160,15 +159,17 @@ Public Class MACaddress
         End If
 
 
-        Dim proc As New Process
-        proc.StartInfo = ProcStartInfo
-        proc.Start()
+        Using proc As New Process
+            proc.StartInfo = ProcStartInfo
+            proc.Start()
 
-        Dim milSecCount As Integer = 45000
+            Dim milSecCount As Integer = 45000
 
-        ' Waits at most 45000 ms (45 s) and then continues whether or not devcon has exited; the
-        ' exit code is never read.
-        proc.WaitForExit(milSecCount)
+            ' Waits at most 45000 ms (45 s). Reading the exit code of a devcon still running then
+            ' throws, like an exit code other than 0.
+            proc.WaitForExit(milSecCount)
+            If proc.ExitCode <> 0 Then Throw New InvalidOperationException("devcon exited with " & proc.ExitCode)
+        End Using
 
         'Kısa süre beklet
 

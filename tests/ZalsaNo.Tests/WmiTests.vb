@@ -187,21 +187,30 @@ Public Class WmiTests
         Assert.Equal("00-1A-2B-3C-4D-5E", MACaddress.GetCurrentMACAddress(Adapter, "-"c))
     End Sub
 
-    ' The program starts in another folder than its own, so that devcon is looked for in its folder.
-    Private Shared Sub Switch(ByVal Caption As String, ByVal Action As String)
-        Dim Start As New ProcessStartInfo(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AdapterSwitch.exe"), """" & Caption & """ " & Action) With {.WorkingDirectory = IO.Path.GetTempPath()}
+    ' The program, in Folder, starts in another folder than its own, so that devcon is looked for in
+    ' its folder. Returns the program's exit code.
+    Private Shared Function Switch(ByVal Caption As String, ByVal Action As String, Optional ByVal Folder As String = Nothing) As Integer
+        Dim Start As New ProcessStartInfo(IO.Path.Combine(If(Folder, AppDomain.CurrentDomain.BaseDirectory), "AdapterSwitch.exe"), """" & Caption & """ " & Action) With {.WorkingDirectory = IO.Path.GetTempPath()}
         Using Program As Process = Process.Start(Start)
             Program.WaitForExit()
-            Assert.Equal(0, Program.ExitCode)
+            Return Program.ExitCode
         End Using
-    End Sub
+    End Function
 
     <Fact>
     Public Sub DisablesAndEnablesAnAdapterThroughDevcon()
         Dim Adapter As Network.NetworkAdaptersRapidInfo = Network.GetNetworkAdapterInfo_ByCaption(Static_, True)
-        Switch(Static_, "disable")
+        Assert.Equal(0, Switch(Static_, "disable"))
         Assert.Equal("", MACaddress.GetCurrentMACAddress(Adapter, ":"c))
-        Switch(Static_, "enable")
+        Assert.Equal(0, Switch(Static_, "enable"))
+        Assert.Equal("00:1A:2B:3C:4D:5E", MACaddress.GetCurrentMACAddress(Adapter, ":"c))
+
+        ' A copy of the program without devcon beside it switches nothing, and says so.
+        Dim Folder As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "zalsano-nodevcon-" & Guid.NewGuid().ToString("N"))).FullName
+        For Each File As String In {"AdapterSwitch.exe", "ZalsaNo.dll", "WmiStandIn.dll"}
+            IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, File), IO.Path.Combine(Folder, File))
+        Next
+        Assert.Equal(1, Switch(Static_, "disable", Folder))
         Assert.Equal("00:1A:2B:3C:4D:5E", MACaddress.GetCurrentMACAddress(Adapter, ":"c))
     End Sub
 
