@@ -179,7 +179,7 @@ Public Class DNShelper
             If mo("Caption") IsNot Nothing Then
                 AdapterName = DirectCast(mo("Caption"), String)
             End If
-            Dim PhysicalAdapter As Boolean
+            Dim PhysicalAdapter As Boolean = False
             If mo("PhysicalAdapter") IsNot Nothing Then
                 PhysicalAdapter = DirectCast(mo("PhysicalAdapter"), Boolean)
             End If
