@@ -119,6 +119,7 @@ Public Class DNShelper
         If RenewAdapters Then
             If Win32_NetworkAdapter IsNot Nothing Then
                 Win32_NetworkAdapter.Dispose()
+                Win32_NetworkAdapter = Nothing
             End If
         End If
 
@@ -145,10 +146,9 @@ Public Class DNShelper
         If RenewAdapters Then
             If Win32_NetworkAdapterConfiguration IsNot Nothing Then
                 Win32_NetworkAdapterConfiguration.Dispose()
+                Win32_NetworkAdapterConfiguration = Nothing
             End If
         End If
-        ' Dispose does not set the field to Nothing, so RenewAdapters is checked here too. Without
-        ' it the disposed collection would be returned.
         If (Win32_NetworkAdapterConfiguration Is Nothing) OrElse (RenewAdapters) Then
             ' get all active network adapters with the help of WMI
             Dim mosNA As New ManagementObjectSearcher _

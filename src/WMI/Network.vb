@@ -161,7 +161,7 @@ Namespace WMI
 
         ''' <summary>
         ''' Nothing until the first query. After that it holds the last query result until a renew
-        ''' replaces it.
+        ''' replaces it, or Nothing where the renew's query failed.
         ''' </summary>
         Private Shared Win32_NetworkAdapter As System.Management.ManagementObjectCollection = Nothing
         Private Shared Win32_NetworkAdapterConfiguration As System.Management.ManagementObjectCollection = Nothing
@@ -235,6 +235,7 @@ Namespace WMI
                 ' Renewing disposes the shared collection before querying again, so a collection
                 ' returned by an earlier call must not be used once any caller passes True.
                 If Win32_NetworkAdapter IsNot Nothing Then Win32_NetworkAdapter.Dispose()
+                Win32_NetworkAdapter = Nothing
             Else
                 ' Without a renew the collection from the first query is reused, and adapters
                 ' added or removed since then are not seen until some call passes True.
@@ -525,6 +526,7 @@ Namespace WMI
             ' the two collections can reflect different moments.
             If RenewAdapters Then
                 If Win32_NetworkAdapterConfiguration IsNot Nothing Then Win32_NetworkAdapterConfiguration.Dispose()
+                Win32_NetworkAdapterConfiguration = Nothing
             Else
                 If Not (Win32_NetworkAdapterConfiguration Is Nothing) Then Return Win32_NetworkAdapterConfiguration
             End If
