@@ -130,6 +130,7 @@ Public Class DNShelper
 
             ' get wmi information from all network adapters
             Dim moNAC As ManagementObjectCollection = mosNA.Get()
+            mosNA.Dispose()
             Win32_NetworkAdapter = moNAC
         End If
 
@@ -156,6 +157,7 @@ Public Class DNShelper
 
             ' get wmi information from all network adapters
             Dim moNAC As ManagementObjectCollection = mosNA.Get()
+            mosNA.Dispose()
             Win32_NetworkAdapterConfiguration = moNAC
         End If
 

@@ -193,6 +193,8 @@ Namespace WMI
                     If Not (String.IsNullOrEmpty(str_Caption)) Then AdaptersCaptions.Add(objManagementObject("Caption"))
                 End If
             Next
+            objManagementObjectCollection.Dispose()
+            objManagementClass.Dispose()
             Return AdaptersCaptions
 
         End Function
@@ -246,6 +248,7 @@ Namespace WMI
                 ' cache has a connection name to look up by.
                 Dim objManagementObjectSearcher_Win32_NetworkAdapter As New System.Management.ManagementObjectSearcher("SELECT * FROM Win32_NetworkAdapter WHERE NetConnectionId != NULL")
                 Dim TempRet_Win32_NetworkAdapter As System.Management.ManagementObjectCollection = objManagementObjectSearcher_Win32_NetworkAdapter.Get()
+                objManagementObjectSearcher_Win32_NetworkAdapter.Dispose()
                 Win32_NetworkAdapter = TempRet_Win32_NetworkAdapter
             End If
             Return Win32_NetworkAdapter
@@ -535,6 +538,7 @@ Namespace WMI
                 ' record filled from this cache.
                 Dim objManagementObjectSearcher_Win32_NetworkAdapterConfiguration As New System.Management.ManagementObjectSearcher("SELECT * FROM Win32_NetworkAdapterConfiguration WHERE IPEnabled = TRUE")
                 Dim TempRet_Win32_NetworkAdapterConfiguration As System.Management.ManagementObjectCollection = objManagementObjectSearcher_Win32_NetworkAdapterConfiguration.Get()
+                objManagementObjectSearcher_Win32_NetworkAdapterConfiguration.Dispose()
                 ' The cache takes the new collection only after Get has returned it.
                 Win32_NetworkAdapterConfiguration = TempRet_Win32_NetworkAdapterConfiguration
             End If

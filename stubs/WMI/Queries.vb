@@ -4,6 +4,7 @@
 Namespace System.Management
 
     Public Class ManagementClass
+        Inherits ComponentModel.Component
         Private ReadOnly ClassName As String
 
         ''' <summary>Path is a class name, with or without a "namespace:" prefix.</summary>
@@ -25,6 +26,7 @@ Namespace System.Management
     End Class
 
     Public Class ManagementObjectSearcher
+        Inherits ComponentModel.Component
         Private Shared ReadOnly Wql As New Text.RegularExpressions.Regex("^\s*SELECT\s+\*\s+FROM\s+(\w+)(?:\s+WHERE\s+(\w+)\s*(=|!=|<>)\s*(\S+|'[^']*'))?\s*$", Text.RegularExpressions.RegexOptions.IgnoreCase)
         Private ReadOnly QueryString As String
 
