@@ -13,11 +13,8 @@ Namespace MM
             Private Class NetworkInterfaceTrafficHolder
                 Public oldBytesSent As Long
                 Public oldBytesReceived As Long
-                Public LastChecktDate As DateTime
+                Public LastCheckDate As DateTime
             End Class
-
-            Private Shared lngBytesSend As Long
-            Private Shared lngBtyesReceived As Long
 
             Private Shared oldNetworkTraffics As New Dictionary(Of String, NetworkInterfaceTrafficHolder)
 
@@ -69,7 +66,7 @@ Namespace MM
                 ' 65535 is free, 65535 is returned anyway, so callers cannot treat the result as
                 ' known to be free.
                 Do While (Not isPortAvailable(StartingPort) And StartingPort < 65535)
-                    StartingPort = StartingPort + System.Convert.ToUInt16(1)
+                    StartingPort = StartingPort + 1US
                 Loop
 
                 Return StartingPort
@@ -111,12 +108,12 @@ Namespace MM
                     Dim internet As System.Collections.Generic.SortedDictionary(Of Tuple(Of Long, Integer), NetworkInterfaceEx) = New SortedDictionary(Of Tuple(Of Long, Integer), NetworkInterfaceEx)
                     Dim statInfo As System.Net.NetworkInformation.IPv4InterfaceStatistics
                     Dim nic As System.Net.NetworkInformation.NetworkInterface
-                    Dim Name As NetworkInterfaceEx
+                    Dim Adapter As NetworkInterfaceEx
                     For Each nic In System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
                         ' Loopback is skipped so it never ranks as the active adapter.
                         If nic.NetworkInterfaceType = NetworkInterfaceType.Loopback Then Continue For
 
-                        Name = New NetworkInterfaceEx(nic)
+                        Adapter = New NetworkInterfaceEx(nic)
 
                         ' Any adapter whose statistics cannot be read throws here and ends the
                         ' whole scan with an empty list, not just a skipped adapter.
@@ -126,11 +123,11 @@ Namespace MM
                                 ' The key is the negated received count, so the ascending
                                 ' SortedDictionary lists the busiest adapter first. The number of
                                 ' adapters found so far keeps apart adapters with the same count.
-                                internet.Add(Tuple.Create(0 - statInfo.BytesReceived, internet.Count), Name)
+                                internet.Add(Tuple.Create(0 - statInfo.BytesReceived, internet.Count), Adapter)
                             End If
                         Else
                             If statInfo.BytesReceived > 0 OrElse statInfo.BytesSent > 0 Then
-                                internet.Add(Tuple.Create(0 - statInfo.BytesReceived, internet.Count), Name)
+                                internet.Add(Tuple.Create(0 - statInfo.BytesReceived, internet.Count), Adapter)
                             End If
 
                         End If
@@ -161,8 +158,7 @@ Namespace MM
                             If ListOnlyOpretionalStatusUP Then
                                 If nic.OperationalStatus <> OperationalStatus.Up Then Continue For
                             End If
-                            Dim tmp As New NetworkInterfaceEx(nic)
-                            retLST.Add(tmp)
+                            retLST.Add(New NetworkInterfaceEx(nic))
                         Catch ex As Exception
 
                         End Try
@@ -229,7 +225,7 @@ Namespace MM
                         .PacketReceived = stats.UnicastPacketsReceived
                         .PacketSent = stats.UnicastPacketsSent
                         Dim TimeDifference As Long
-                        TimeDifference = CLng((current - holder.LastChecktDate).TotalMilliseconds)
+                        TimeDifference = CLng((current - holder.LastCheckDate).TotalMilliseconds)
                         ' Integer division by zero would throw, so two calls within the same
                         ' millisecond report zero speed instead.
                         If TimeDifference > 0 Then
@@ -246,7 +242,7 @@ Namespace MM
                         'keep old - chagne to new
                         holder.oldBytesReceived = .BytesReceived
                         holder.oldBytesSent = .BytesSent
-                        holder.LastChecktDate = current
+                        holder.LastCheckDate = current
                     End With
 
                 Else
@@ -263,7 +259,7 @@ Namespace MM
 
                         tmp.oldBytesReceived = .BytesReceived
                         tmp.oldBytesSent = .BytesSent
-                        tmp.LastChecktDate = current
+                        tmp.LastCheckDate = current
                     End With
                     oldNetworkTraffics.Add(nic.Name, tmp)
                 End If
@@ -357,8 +353,8 @@ Namespace MM
 
         Public Shared Function isDNSserverUP(ByVal dns As String, Optional ByVal WebAddressToTEST As String = "www.wikipedia.org") As Boolean
 
-            Using trc As Process = ProcessH.Run_Process_and_Read_Outputs("nslookup", WebAddressToTEST & " " & dns, False, "")
-                Using sr As IO.StreamReader = trc.StandardOutput
+            Using nslookup As Process = ProcessH.Run_Process_and_Read_Outputs("nslookup", WebAddressToTEST & " " & dns, False, "")
+                Using sr As IO.StreamReader = nslookup.StandardOutput
                     Dim str As String = sr.ReadToEnd
                     ' Runs of spaces are collapsed before the match, so spacing differences in the
                     ' output do not hide the timeout text.
@@ -380,12 +376,12 @@ Namespace MM
         Public Shared Function GetIPAddressListFromHostName(ByVal HostNameOrURL As String, ByRef resolvedIPAddresses() As IPAddress) As Boolean
 
             Try
-                Dim shPoint As IPHostEntry = Dns.GetHostEntry(HostNameOrURL)
-                If shPoint IsNot Nothing AndAlso shPoint.AddressList IsNot Nothing AndAlso shPoint.AddressList.Length > 0 Then
+                Dim hostEntry As IPHostEntry = Dns.GetHostEntry(HostNameOrURL)
+                If hostEntry IsNot Nothing AndAlso hostEntry.AddressList IsNot Nothing AndAlso hostEntry.AddressList.Length > 0 Then
 
                     ' resolvedIPAddresses is assigned only on success. On False it keeps whatever
                     ' the caller passed in.
-                    resolvedIPAddresses = shPoint.AddressList
+                    resolvedIPAddresses = hostEntry.AddressList
                     Return True
 
                 End If
@@ -571,10 +567,6 @@ Namespace MM
                                 len = dataFromServer(ad)
                                 ad += 9
 
-                                For i As Integer = ad To dataFromServer.Length - 1
-
-                                Next
-
                                 Dim Answer As String = ""
                                 Select Case len
                                     Case 1
@@ -695,16 +687,12 @@ Namespace MM
 
             <XmlIgnore()>
             Public Shared SortByBytesReceived_ASC As Comparison(Of NetworkInterfaceEx) = Function(object1 As NetworkInterfaceEx, object2 As NetworkInterfaceEx) As Integer
-                                                                                             Dim res As Integer = -1
-                                                                                             res = object1.BytesReceived.CompareTo(object2.BytesReceived)
-                                                                                             Return res
+                                                                                             Return object1.BytesReceived.CompareTo(object2.BytesReceived)
                                                                                          End Function
 
             <XmlIgnore()>
             Public Shared SortByBytesReceived_DESC As Comparison(Of NetworkInterfaceEx) = Function(object1 As NetworkInterfaceEx, object2 As NetworkInterfaceEx) As Integer
-                                                                                              Dim res As Integer = -1
-                                                                                              res = object1.BytesReceived.CompareTo(object2.BytesReceived)
-                                                                                              Return 0 - res
+                                                                                              Return 0 - object1.BytesReceived.CompareTo(object2.BytesReceived)
                                                                                           End Function
 
             ''' <summary>
