@@ -129,9 +129,8 @@ Public Class DNShelper
                             ("SELECT * FROM Win32_NetworkAdapter")
 
             ' get wmi information from all network adapters
-            Dim moNAC As ManagementObjectCollection = mosNA.Get()
+            Win32_NetworkAdapter = mosNA.Get()
             mosNA.Dispose()
-            Win32_NetworkAdapter = moNAC
         End If
 
         Return Win32_NetworkAdapter
@@ -156,9 +155,8 @@ Public Class DNShelper
                 ("SELECT * FROM Win32_NetworkAdapterConfiguration WHERE IPEnabled = TRUE")
 
             ' get wmi information from all network adapters
-            Dim moNAC As ManagementObjectCollection = mosNA.Get()
+            Win32_NetworkAdapterConfiguration = mosNA.Get()
             mosNA.Dispose()
-            Win32_NetworkAdapterConfiguration = moNAC
         End If
 
         Return Win32_NetworkAdapterConfiguration
@@ -385,7 +383,6 @@ Public Class DNShelper
         ' and the loop carries on.
         On Error Resume Next
 
-        Dim success As Boolean = False
         ' Host names are resolved to addresses. Blank or unresolvable entries are dropped, and one
         ' name can yield several addresses.
         Dim expecteddns As List(Of String) = GetIPAddressList(servers)
@@ -413,10 +410,6 @@ Public Class DNShelper
 
             Dim strCaption As String = ""
             Dim strDescription As String = ""
-            Dim IpAddresses() As String
-            Dim SubnetMasks() As String
-            Dim gateways() As String
-            Dim DNS_Servers() As String
 
             'strCaption = AdapterName sample:  [00000004] 
             'strDescription = AdapterDescription sample:  Virtual Machine Adapter
@@ -427,19 +420,6 @@ Public Class DNShelper
             End If
             If mo("Description") IsNot Nothing Then
                 strDescription = DirectCast(mo("Description"), String)
-            End If
-            If mo("IPAddress") IsNot Nothing Then
-                IpAddresses = DirectCast(mo("IPAddress"), String())
-            End If
-            If mo("IPSubnet") IsNot Nothing Then
-                SubnetMasks = DirectCast(mo("IPSubnet"), String())
-            End If
-
-            If mo("DefaultIPGateway") IsNot Nothing Then
-                gateways = DirectCast(mo("DefaultIPGateway"), String())
-            End If
-            If mo("DNSServerSearchOrder") IsNot Nothing Then
-                DNS_Servers = DirectCast(mo("DNSServerSearchOrder"), String())
             End If
 
             Dim DHCPEnabled As Boolean
@@ -458,33 +438,33 @@ Public Class DNShelper
             If NetworkAdapter IsNot Nothing Then
                 ConnectionID = NetworkAdapter.NetConnectionID
             End If
-            Dim adapterstaticise As Boolean = True
+            Dim ChangeAdapter As Boolean = True
 
             ' Expects servers to hold at least two entries. And does not short-circuit, so both
             ' indexes are always read.
             If DHCPEnabled = False And servers(0) = "" And servers(1) = "" Then
-                adapterstaticise = False
+                ChangeAdapter = False
             End If
             ' A static adapter with both requested entries blank is left untouched and reported in
             ' red with its current DNS servers.
-            If Not adapterstaticise Then
+            If Not ChangeAdapter Then
 
 
-                Dim dnslerultra As String() = DirectCast(mo.Properties("DnsServerSearchOrder").Value, String())
+                Dim adapterDnsServers As String() = DirectCast(mo.Properties("DnsServerSearchOrder").Value, String())
 
                 DHCPEnabledFALSEolanvarmi = True
                 Report2kullanici.Append("<b><font color=""#FF0000"">*</font></b> ")
                 If Not String.IsNullOrEmpty(ConnectionID) Then
                     Report2kullanici.Append(String.Format("<b>{0}</b>", ConnectionID)).Append("<br/>" & RaporIcindekiTab & RaporIcindekiTab)
                 End If
-                Report2kullanici.Append(strDescription).Append("<br/>").Append(RaporIcindekiTab & RaporIcindekiTab).Append(GetDNSStrings(dnslerultra)).Append("  , DHCPEnabled: " & DHCPEnabled.ToString()).Append("<br/>").Append("<br/>")
+                Report2kullanici.Append(strDescription).Append("<br/>").Append(RaporIcindekiTab & RaporIcindekiTab).Append(GetDNSStrings(adapterDnsServers)).Append("  , DHCPEnabled: " & DHCPEnabled.ToString()).Append("<br/>").Append("<br/>")
                 Continue For
 
             End If
 
             ' Sends the resolved addresses, not the names the caller passed in.
             objNewDNS("DNSServerSearchOrder") = expecteddns.ToArray
-            Dim objSetDNSServerSearchOrder As ManagementBaseObject = mo.InvokeMethod("SetDNSServerSearchOrder", objNewDNS, Nothing)
+            mo.InvokeMethod("SetDNSServerSearchOrder", objNewDNS, Nothing)
 
 
             ' Pumps pending window messages so the form keeps repainting during the pause below.
@@ -505,17 +485,17 @@ Public Class DNShelper
 
             ' Intersect gives each address once, so a repeated address is counted once here too.
             If commonset <> expecteddns.Distinct().Count Then
-                Dim dnslerultra As String() = DirectCast(mo.Properties("DnsServerSearchOrder").Value, String())
+                Dim adapterDnsServers As String() = DirectCast(mo.Properties("DnsServerSearchOrder").Value, String())
 
                 DHCPEnabledFALSEolanvarmi = True
                 Report2kullanici.Append("<b><font color=""#FF0000"">*</font></b> ")
                 If Not String.IsNullOrEmpty(ConnectionID) Then
                     Report2kullanici.Append(String.Format("<b>{0}</b>", ConnectionID)).Append("<br/>" & RaporIcindekiTab & RaporIcindekiTab)
                 End If
-                Report2kullanici.Append(strDescription).Append("<br/>").Append(RaporIcindekiTab & RaporIcindekiTab).Append(GetDNSStrings(dnslerultra)).Append("  , DHCPEnabled: " & DHCPEnabled.ToString()).Append("<br/>").Append("<br/>")
+                Report2kullanici.Append(strDescription).Append("<br/>").Append(RaporIcindekiTab & RaporIcindekiTab).Append(GetDNSStrings(adapterDnsServers)).Append("  , DHCPEnabled: " & DHCPEnabled.ToString()).Append("<br/>").Append("<br/>")
             Else
 
-                Dim dnslerultra As String() = DirectCast(mo.Properties("DnsServerSearchOrder").Value, String())
+                Dim adapterDnsServers As String() = DirectCast(mo.Properties("DnsServerSearchOrder").Value, String())
 
                 ' Three green stars mark an adapter whose expected servers were all found. One red
                 ' star marks a mismatch or a skipped static adapter.
@@ -523,7 +503,7 @@ Public Class DNShelper
                 If Not String.IsNullOrEmpty(ConnectionID) Then
                     Report2kullanici.Append(String.Format("<b>{0}</b>", ConnectionID)).Append("<br/>" & RaporIcindekiTab & RaporIcindekiTab)
                 End If
-                Report2kullanici.Append(strDescription).Append("<br/>").Append(RaporIcindekiTab & RaporIcindekiTab).Append(GetDNSStrings(dnslerultra)).Append("  , DHCPEnabled: " & DHCPEnabled.ToString()).Append("<br/>").Append("<br/>")
+                Report2kullanici.Append(strDescription).Append("<br/>").Append(RaporIcindekiTab & RaporIcindekiTab).Append(GetDNSStrings(adapterDnsServers)).Append("  , DHCPEnabled: " & DHCPEnabled.ToString()).Append("<br/>").Append("<br/>")
 
             End If
         Next mo
@@ -728,9 +708,9 @@ Public Class DNShelper
                 objNewDNS("DNSServerSearchOrder") = Nothing
                 ' EnableDHCP runs first. The null DNS list that follows removes fixed DNS servers,
                 ' so DNS also comes from DHCP.
-                Dim objEnableDHCP As ManagementBaseObject = mo.InvokeMethod("EnableDHCP", Nothing, Nothing)
+                mo.InvokeMethod("EnableDHCP", Nothing, Nothing)
 
-                Dim objSetDNSServerSearchOrder As ManagementBaseObject = mo.InvokeMethod("SetDNSServerSearchOrder", objNewDNS, Nothing)
+                mo.InvokeMethod("SetDNSServerSearchOrder", objNewDNS, Nothing)
             End If
         Next mo
     End Sub
@@ -774,9 +754,9 @@ Public Class DNShelper
                 objNewDNS("DNSServerSearchOrder") = New String() {DNS1, DNS2}
                 ' The address, the gateway and then DNS are set as three separate WMI calls, in
                 ' this order.
-                Dim objEnableStatic As ManagementBaseObject = mo.InvokeMethod("EnableStatic", objNewIP, Nothing)
-                Dim objSetGateways As ManagementBaseObject = mo.InvokeMethod("SetGateways", objGatewayParam, Nothing)
-                Dim objSetDNSServerSearchOrder As ManagementBaseObject = mo.InvokeMethod("SetDNSServerSearchOrder", objNewDNS, Nothing)
+                mo.InvokeMethod("EnableStatic", objNewIP, Nothing)
+                mo.InvokeMethod("SetGateways", objGatewayParam, Nothing)
+                mo.InvokeMethod("SetDNSServerSearchOrder", objNewDNS, Nothing)
                 Exit For
             End If
         Next mo
