@@ -61,8 +61,8 @@ Public Class MACaddress
 
             Try
                 While wmicols.MoveNext
-                    Dim curent As ManagementObject = wmicols.Current
-                    Dim Caption As String = CStr(curent("Caption"))
+                    Dim current As ManagementObject = wmicols.Current
+                    Dim Caption As String = CStr(current("Caption"))
 
 
                     ' Every adapter whose caption matches runs devcon, always with this Adapter's
@@ -99,12 +99,7 @@ Public Class MACaddress
 
     Private Shared Function EnDisAdapterWithDevconExe(ByVal Adapter As ZalsaNo.WMI.Network.NetworkAdaptersRapidInfo, Disable As Boolean) As Boolean
 
-        If Disable = True Then
-            EnableDisableAdapterWithDevconExe(Adapter, True)
-        Else
-            EnableDisableAdapterWithDevconExe(Adapter, False)
-
-        End If
+        EnableDisableAdapterWithDevconExe(Adapter, Disable)
 
         Return True
 
@@ -136,8 +131,7 @@ Public Class MACaddress
         ' the argument. The "@" prefix makes devcon match the exact device instance ID.
         PNPDeviceID = PNPDeviceID.Replace(Chr(34), "")
 
-        Dim ProcStartInfo As ProcessStartInfo
-        ProcStartInfo = New ProcessStartInfo()
+        Dim ProcStartInfo As New ProcessStartInfo()
 
         ' devcon runs in the application's startup folder, and is named below under that folder, so
         ' that it is found there whatever the current folder is.

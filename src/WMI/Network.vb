@@ -247,9 +247,8 @@ Namespace WMI
                 ' Only adapters that have a NetConnectionID are listed, so every entry in this
                 ' cache has a connection name to look up by.
                 Dim objManagementObjectSearcher_Win32_NetworkAdapter As New System.Management.ManagementObjectSearcher("SELECT * FROM Win32_NetworkAdapter WHERE NetConnectionId != NULL")
-                Dim TempRet_Win32_NetworkAdapter As System.Management.ManagementObjectCollection = objManagementObjectSearcher_Win32_NetworkAdapter.Get()
+                Win32_NetworkAdapter = objManagementObjectSearcher_Win32_NetworkAdapter.Get()
                 objManagementObjectSearcher_Win32_NetworkAdapter.Dispose()
-                Win32_NetworkAdapter = TempRet_Win32_NetworkAdapter
             End If
             Return Win32_NetworkAdapter
         End Function
@@ -537,10 +536,8 @@ Namespace WMI
                 ' Only configurations with IP enabled are returned, so IPEnabled is True in every
                 ' record filled from this cache.
                 Dim objManagementObjectSearcher_Win32_NetworkAdapterConfiguration As New System.Management.ManagementObjectSearcher("SELECT * FROM Win32_NetworkAdapterConfiguration WHERE IPEnabled = TRUE")
-                Dim TempRet_Win32_NetworkAdapterConfiguration As System.Management.ManagementObjectCollection = objManagementObjectSearcher_Win32_NetworkAdapterConfiguration.Get()
+                Win32_NetworkAdapterConfiguration = objManagementObjectSearcher_Win32_NetworkAdapterConfiguration.Get()
                 objManagementObjectSearcher_Win32_NetworkAdapterConfiguration.Dispose()
-                ' The cache takes the new collection only after Get has returned it.
-                Win32_NetworkAdapterConfiguration = TempRet_Win32_NetworkAdapterConfiguration
             End If
             Return Win32_NetworkAdapterConfiguration
         End Function
@@ -755,8 +752,8 @@ Namespace WMI
                 ' Nothing and writes no line.
                 If item("DefaultIPGateway") IsNot Nothing Then .DefaultIPGateway = CType(item("DefaultIPGateway"), String())
                 If .DefaultIPGateway IsNot Nothing Then
-                    For Each shtTemp3 In .DefaultIPGateway
-                        sb.AppendLine(str_DefaultIPGateway & shtTemp3)
+                    For Each item1 As String In .DefaultIPGateway
+                        sb.AppendLine(str_DefaultIPGateway & item1)
                     Next
                 Else
                     If .DefaultIPGateway IsNot Nothing Then sb.AppendLine(str_DefaultIPGateway & "Nothing")
