@@ -12,7 +12,7 @@ Public Class DNSregistreySettingsAndTasks
     ''' Any change to this path or to DorteDor makes entries written under the old path unreachable
     ''' to every method here.
     ''' </summary>
-    Private Shared RegRoothPath As String = "SOFTWARE\" & DorteDor & "\products"
+    Private Shared RegRootPath As String = "SOFTWARE\" & DorteDor & "\products"
 
     Private Shared KullanicilarKlasoru As String = "DNS-Settings-For-Users"
     Private Shared AutomaticDNSfolder As String = "AutomaticDNS4Users"
@@ -53,7 +53,7 @@ Public Class DNSregistreySettingsAndTasks
         Try
             If DNSler Is Nothing Then Return False
             If DNSler.Count <> 2 Then Return False
-            Dim KullaniciDNSpath As String = RegRoothPath & "\" & KullanicilarKlasoru
+            Dim KullaniciDNSpath As String = RegRootPath & "\" & KullanicilarKlasoru
             Dim SubKeyName As String = AutomaticDNS4Users
             If is4Administrators Then SubKeyName = AutomaticDNS4Admins
             Using regKey As Microsoft.Win32.RegistryKey = ZalsaNo.MM.Registery.OpenRegKey(Microsoft.Win32.RegistryHive.LocalMachine, True, ZalsaNo.MM.Registery.RegisterBitnes.Auto)
@@ -88,7 +88,7 @@ Public Class DNSregistreySettingsAndTasks
         Try
             Dim DnsCollection = New Collection(Of String)
 
-            Dim KullaniciDNSpath As String = RegRoothPath & "\" & KullanicilarKlasoru
+            Dim KullaniciDNSpath As String = RegRootPath & "\" & KullanicilarKlasoru
             Dim SubKeyName As String = AutomaticDNS4Users
             If is4Administrators Then SubKeyName = AutomaticDNS4Admins
             Using regKey As Microsoft.Win32.RegistryKey = ZalsaNo.MM.Registery.OpenRegKey(Microsoft.Win32.RegistryHive.LocalMachine, True, ZalsaNo.MM.Registery.RegisterBitnes.Auto)
@@ -124,7 +124,7 @@ Public Class DNSregistreySettingsAndTasks
     ''' </summary>
     Public Shared Function KullaniciAutomaticDNSAyarlariniSil() As Boolean
         Try
-            Dim KullaniciDNSpath As String = RegRoothPath & "\" & KullanicilarKlasoru
+            Dim KullaniciDNSpath As String = RegRootPath & "\" & KullanicilarKlasoru
             Using regKey As Microsoft.Win32.RegistryKey = ZalsaNo.MM.Registery.OpenRegKey(Microsoft.Win32.RegistryHive.LocalMachine, True, ZalsaNo.MM.Registery.RegisterBitnes.Auto)
                 If regKey IsNot Nothing Then
                     Using userDNScollectionRegkey As Microsoft.Win32.RegistryKey = regKey.OpenSubKey(KullaniciDNSpath, Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
@@ -224,7 +224,7 @@ Public Class DNSregistreySettingsAndTasks
             If DNSler Is Nothing Then Return False
             If DNSler.Count <> 2 Then Return False
             If String.IsNullOrEmpty(SID) Then Return False
-            Dim KullaniciDNSpath As String = RegRoothPath & "\" & KullanicilarKlasoru
+            Dim KullaniciDNSpath As String = RegRootPath & "\" & KullanicilarKlasoru
             Using regKey As Microsoft.Win32.RegistryKey = ZalsaNo.MM.Registery.OpenRegKey(Microsoft.Win32.RegistryHive.LocalMachine, True, ZalsaNo.MM.Registery.RegisterBitnes.Auto)
                 If regKey IsNot Nothing Then
                     Using userDNScollectionRegkey As Microsoft.Win32.RegistryKey = regKey.CreateSubKey(KullaniciDNSpath, Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
@@ -256,7 +256,7 @@ Public Class DNSregistreySettingsAndTasks
         Try
             If String.IsNullOrEmpty(SID) Then Return Nothing
             Dim DnsCollection = New Collection(Of String)
-            Dim KullaniciDNSpath As String = RegRoothPath & "\" & KullanicilarKlasoru
+            Dim KullaniciDNSpath As String = RegRootPath & "\" & KullanicilarKlasoru
             Using regKey As Microsoft.Win32.RegistryKey = ZalsaNo.MM.Registery.OpenRegKey(Microsoft.Win32.RegistryHive.LocalMachine, True, ZalsaNo.MM.Registery.RegisterBitnes.Auto)
                 If regKey IsNot Nothing Then
                     Using userDNScollectionRegkey As Microsoft.Win32.RegistryKey = regKey.OpenSubKey(KullaniciDNSpath, False)
@@ -288,7 +288,7 @@ Public Class DNSregistreySettingsAndTasks
     Public Shared Function KullaniciDNSAyarlariniSil(SID As String) As Boolean
         Try
             If String.IsNullOrEmpty(SID) Then Return False
-            Dim KullaniciDNSpath As String = RegRoothPath & "\" & KullanicilarKlasoru
+            Dim KullaniciDNSpath As String = RegRootPath & "\" & KullanicilarKlasoru
             Using regKey As Microsoft.Win32.RegistryKey = ZalsaNo.MM.Registery.OpenRegKey(Microsoft.Win32.RegistryHive.LocalMachine, True, ZalsaNo.MM.Registery.RegisterBitnes.Auto)
                 If regKey IsNot Nothing Then
                     Using userDNScollectionRegkey As Microsoft.Win32.RegistryKey = regKey.OpenSubKey(KullaniciDNSpath, Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
